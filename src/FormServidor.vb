@@ -17,7 +17,7 @@ Public Class FormServidor
     ''' thread.
     ''' </summary>
     Dim lstIP As New ListBox
-    Dim IpServidor As IPAddress = IPAddress.Parse("192.168.0.24")
+    Dim IpServidor As IPAddress = IPAddress.Parse(My.Settings.IpServidor)
     Dim Porta As Integer = 1001
 
     Private Servidor As New TcpListener(IpServidor, Porta)

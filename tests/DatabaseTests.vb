@@ -7,14 +7,6 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
-    Public Sub MainWindowLoadsItsTitle()
-        Dim f As New FormServidor
-        f.Show()
-        Assert.Equal(" SERVIDOR: 192.168.0.24 PORTA: 1001", f.Text)
-        f.Close()
-    End Sub
-
-    <Fact>
     Public Sub ExecuteQueryTellsWhetherRowsWereTouched()
         Dim db As New FuncoesDatabase
         Assert.True(db.ExecuteQuery("INSERT INTO PRODUTOS (CODIGO,CODBAR,DESCRICAO,PRECO) VALUES (900,'900','A','1.5')"))

@@ -1,6 +1,9 @@
 Imports System.Collections.Generic
 Imports TerminaisIP_VT100
 
+' The tests share the server's port and the stand-in database: one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ' Test helpers: the stand-in database and the program's modal message boxes.
 Public Module Helpers
 
@@ -11,6 +14,24 @@ Public Module Helpers
             db.ExecuteQuery(s)
         Next
     End Sub
+
+    ''' <summary>Empties the tables and adds an operator (senha 1234) and two products.</summary>
+    Public Sub Reset()
+        Sql("DELETE FROM OPERADORES", "DELETE FROM PRODUTOS", "DELETE FROM COMANDAS", "DELETE FROM ITENS",
+            "INSERT INTO OPERADORES (OPERDOR,NOME,SENHA) VALUES (1,'ANA','1234')",
+            "INSERT INTO PRODUTOS (CODIGO,CODBAR,DESCRICAO,PRECO) VALUES (1,'789','CERVEJA','7.5')",
+            "INSERT INTO PRODUTOS (CODIGO,CODBAR,DESCRICAO,PRECO) VALUES (2,'790','AGUA','3')")
+    End Sub
+
+    ''' <summary>Lets the window's timers run until the condition holds or the seconds pass.</summary>
+    Public Function Pump(ByVal until As Func(Of Boolean), Optional ByVal seconds As Double = 5) As Boolean
+        Dim limit = Date.Now.AddSeconds(seconds)
+        While Not until() AndAlso Date.Now < limit
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Return until()
+    End Function
 
     ''' <summary>Runs an action on this thread, closing each message box that it opens; returns
     ''' their captions.</summary>

@@ -42,6 +42,15 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("192.168.0.24")> _
+        Public ReadOnly Property IpServidor() As String
+            Get
+                Return CType(Me("IpServidor"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
