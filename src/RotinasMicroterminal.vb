@@ -212,7 +212,7 @@ Public Class RotinasMicroterminal
                     Dim tT As Double = 0.0
                     dr = db.ExecuteAndGetReader("SELECT SUM(ITENS.TOT) AS Expr1  FROM COMANDAS INNER JOIN ITENS ON COMANDAS.CODIGO = ITENS.COM  WHERE ITENS.COM =" & IDC)
                     While dr.Read
-                        tT = dr(0)
+                        If Not IsDBNull(dr(0)) Then tT = dr(0)
                     End While
                     dr.Close()
                     sSql = "UPDATE COMANDAS SET COMANDAS.TOTAL ='" & tT & "' WHERE COMANDAS.CODIGO = " & IDC
@@ -247,11 +247,11 @@ Public Class RotinasMicroterminal
                 ServerCompareRotina(Rotina)
             Case 27
                 Select Case Rotina
-                    Case 3
+                    Case 4
                         Rotina = 1
-                    Case 5
+                    Case 6
                         Rotina = 3
-                    Case 7
+                    Case 8
                         Rotina = 5
                     Case 9
                         Rotina = 7
@@ -271,61 +271,61 @@ Public Class RotinasMicroterminal
             Case 46
 
             Case 48
-                If Not Rotina = 1 Then
+                If Not Rotina = 2 Then
                     ServerSend(rx)
                 Else
                     ServerSend("*")
                 End If
             Case 49
-                If Not Rotina = 1 Then
+                If Not Rotina = 2 Then
                     ServerSend(rx)
                 Else
                     ServerSend("*")
                 End If
             Case 50
-                If Not Rotina = 1 Then
+                If Not Rotina = 2 Then
                     ServerSend(rx)
                 Else
                     ServerSend("*")
                 End If
             Case 51
-                If Not Rotina = 1 Then
+                If Not Rotina = 2 Then
                     ServerSend(rx)
                 Else
                     ServerSend("*")
                 End If
             Case 52
-                If Not Rotina = 1 Then
+                If Not Rotina = 2 Then
                     ServerSend(rx)
                 Else
                     ServerSend("*")
                 End If
             Case 53
-                If Not Rotina = 1 Then
+                If Not Rotina = 2 Then
                     ServerSend(rx)
                 Else
                     ServerSend("*")
                 End If
             Case 54
-                If Not Rotina = 1 Then
+                If Not Rotina = 2 Then
                     ServerSend(rx)
                 Else
                     ServerSend("*")
                 End If
             Case 55
-                If Not Rotina = 1 Then
+                If Not Rotina = 2 Then
                     ServerSend(rx)
                 Else
                     ServerSend("*")
                 End If
             Case 56
-                If Not Rotina = 1 Then
+                If Not Rotina = 2 Then
                     ServerSend(rx)
                 Else
                     ServerSend("*")
                 End If
             Case 57
-                If Not Rotina = 1 Then
+                If Not Rotina = 2 Then
                     ServerSend(rx)
                 Else
                     ServerSend("*")
