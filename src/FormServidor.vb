@@ -109,7 +109,8 @@ Public Class FormServidor
                 ' 10004 is raised when Stop interrupts the blocking accept.
                 If ex.ErrorCode = 10004 Then
                     lstIP.Items.Clear()
-                    Microterminal.Close()
+                    If Microterminal IsNot Nothing Then Microterminal.Close()
+                    Exit Sub
                 End If
             End Try
 

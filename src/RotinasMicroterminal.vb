@@ -47,6 +47,8 @@ Public Class RotinasMicroterminal
                 ServerCompareRx(rx)
             Catch ex As IOException
                 Exit Sub
+            Catch ex As ObjectDisposedException
+                Exit Sub
             End Try
         Loop
     End Sub
@@ -60,6 +62,8 @@ Public Class RotinasMicroterminal
 
         Catch ex As IOException
             MsgBox(ex.Message)
+            Exit Sub
+        Catch ex As ObjectDisposedException
             Exit Sub
         End Try
     End Sub
