@@ -26,7 +26,7 @@ Namespace Global.System.Data.OleDb
                 Dim kv() As String = part.Split("="c)
                 If kv.Length = 2 AndAlso kv(0).Trim().ToLower() = "data source" Then base = IO.Path.GetFileNameWithoutExtension(kv(1).Trim())
             Next
-            Cn = New MySqlConnection("Server=127.0.0.1;Port=3306;User ID=root;Database=" & base & "")
+            Cn = New MySqlConnection("Server=127.0.0.1;Port=3306;User ID=root;Database=" & base)
         End Sub
 
         Public ReadOnly Property State As ConnectionState

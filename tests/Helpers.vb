@@ -1,4 +1,3 @@
-Imports System.Collections.Generic
 Imports TerminaisIP_VT100
 
 ' The tests share the server's port and the stand-in database: one at a time.
