@@ -58,9 +58,9 @@ Public Class FormServidor
             End If
 
         Catch ex As System.Net.Sockets.SocketException
-            ' 10049 means the configured address does not belong to this machine. The caption is
-            ' restored because it was changed before Start failed.
-            If ex.ErrorCode = 10049 Then
+            ' 10049 means the configured address does not belong to this machine, 10048 that the
+            ' port is in use. The caption is restored because it was changed before Start failed.
+            If ex.ErrorCode = 10049 Or ex.ErrorCode = 10048 Then
                 Dim msg = "Verifique o número do IP e da porta do Servidor"
                 MsgBox(msg, MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "Servidor não encontrado...")
 
@@ -71,13 +71,16 @@ Public Class FormServidor
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles PrencheLista.Tick
 
         ListIP.Items.Clear()
-        ListIP.Items.AddRange(lstIP.Items)
+        ' The accept thread changes lstIP: it is held while it is copied and numbered.
+        SyncLock lstIP
+            ListIP.Items.AddRange(lstIP.Items)
 
-        Dim n As Integer
-        ' Numbers are added only in ListIP, so lstIP keeps bare addresses for the Contains check.
-        For n = 0 To lstIP.Items.Count - 1 Step +1
-            ListIP.Items(n) = (CStr(n + 1) & "-") & ListIP.Items(n)
-        Next
+            Dim n As Integer
+            ' Numbers are added only in ListIP, so lstIP keeps bare addresses for the Contains check.
+            For n = 0 To lstIP.Items.Count - 1 Step +1
+                ListIP.Items(n) = (CStr(n + 1) & "-") & ListIP.Items(n)
+            Next
+        End SyncLock
 
     End Sub
     Private Sub ServerConnectionRequest()
@@ -96,12 +99,14 @@ Public Class FormServidor
                     Dim Address As String = endpoint.Address.ToString
                     ' A reconnecting terminal is moved to the end, keeping one entry per address
                     ' in order of last connection.
-                    If Not (lstIP.Items.Contains(Address)) Then
-                        lstIP.Items.Add(Address)
-                    Else
-                        lstIP.Items.Remove(Address)
-                        lstIP.Items.Add(Address)
-                    End If
+                    SyncLock lstIP
+                        If Not (lstIP.Items.Contains(Address)) Then
+                            lstIP.Items.Add(Address)
+                        Else
+                            lstIP.Items.Remove(Address)
+                            lstIP.Items.Add(Address)
+                        End If
+                    End SyncLock
                 End If
 
             Catch ex As System.Net.Sockets.SocketException

@@ -30,7 +30,7 @@ Public Class FuncoesComanda
             ' Because of the inner join, an order whose OPER has no OPERADORES row gets no header
             ' lines.
             dr = db.ExecuteAndGetReader("SELECT COMANDAS.TERM,COMANDAS.DATA,COMANDAS.HORA,COMANDAS.OPER, OPERADORES.NOME, COMANDAS.COMANDA, COMANDAS.TOTAL, COMANDAS.CODIGO FROM OPERADORES INNER JOIN COMANDAS ON OPERADORES.OPERDOR = COMANDAS.OPER WHERE COMANDAS.CODIGO = " & dr1(0))
-            Dim TOT As Double
+            Dim TOT As Double = 0
             While dr.Read()
                 lstcom.Items.Add("COMANDA: " & dr(5) & "    TERM: " & dr(0))
                 lstcom.Items.Add("DATA: " & Format(dr(1), "dd/MM/yyyy") & "   HORA: " & Format(dr(2), "HH:mm:ss"))

@@ -71,6 +71,7 @@ Public Class FuncoesDatabase
             Cmd.Connection = conn
             Cmd.CommandText = strCmdTxt
             Cmd.CommandType = CommandType.Text
+            If isTran Then Cmd.Transaction = trans
             Dim da As New OleDbDataAdapter(Cmd)
             dt = New DataTable
             da.Fill(dt)
@@ -79,7 +80,7 @@ Public Class FuncoesDatabase
         Catch ex As OleDbException
             Throw ex
         Finally
-            conn.Close()
+            If Not isTran Then conn.Close()
         End Try
     End Function
 

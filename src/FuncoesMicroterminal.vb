@@ -18,7 +18,7 @@ Public Class FuncoesMicroterminal
     End Function
     Public Function CursorDeslocaDireita() As String
         CursorDeslocaDireita = vbNullString
-        CursorDeslocaDireita = Chr(27) & "[M"
+        CursorDeslocaDireita = Chr(27) & "[C"
     End Function
     Public Function Backspace() As String
         Backspace = vbNullString
@@ -26,7 +26,7 @@ Public Class FuncoesMicroterminal
     End Function
     Public Function LineFeed() As String
         LineFeed = vbNullString
-        LineFeed = "^J"
+        LineFeed = Chr(10)
     End Function
     Public Function DesabilitaImpressaoSimultanea() As String
         DesabilitaImpressaoSimultanea = vbNullString

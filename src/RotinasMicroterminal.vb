@@ -42,15 +42,17 @@ Public Class RotinasMicroterminal
         Do
             Try
                 I = T_Rede.Read(bytes, 0, bytes.Length)
-                If I = 0 Then Exit Sub
+                If I = 0 Then Exit Do
                 rx = System.Text.Encoding.ASCII.GetString(bytes, 0, I)
                 ServerCompareRx(rx)
             Catch ex As IOException
-                Exit Sub
+                Exit Do
             Catch ex As ObjectDisposedException
-                Exit Sub
+                Exit Do
             End Try
         Loop
+        Microterminal.Close()
+        db.CloseConn()
     End Sub
 
     Private Sub ServerSend(ByVal sTx As String)
@@ -62,6 +64,7 @@ Public Class RotinasMicroterminal
 
         Catch ex As IOException
             MsgBox(ex.Message)
+            Microterminal.Close()
             Exit Sub
         Catch ex As ObjectDisposedException
             Exit Sub
@@ -120,7 +123,7 @@ Public Class RotinasMicroterminal
                         COM = dados
                         sSql = " INSERT INTO COMANDAS (TERM,COMANDA,OPER) VALUES (" & IDM & ",'" & Replace(dados, "'", "''") & "'," & IDO & ")"
                         If db.ExecuteQuery(sSql) Then
-                            dr = db.ExecuteAndGetReader("SELECT MAX(CODIGO) FROM COMANDAS")
+                            dr = db.ExecuteAndGetReader("SELECT MAX(CODIGO) FROM COMANDAS WHERE TERM = " & IDM)
                             While dr.Read
                                 IDC = dr(0).ToString
                             End While

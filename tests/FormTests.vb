@@ -64,7 +64,13 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub IniciarWithAnAddressNotOnThisMachineWarns()
+    Public Sub IniciarWarnsWithAnAddressNotOnThisMachineOrABusyPort()
+        Dim busy As New TcpListener(Net.IPAddress.Loopback, 1001)
+        busy.Start()
+        Dim captions = Answering(Sub() f.BtnIniciar.PerformClick())
+        busy.Stop()
+        Assert.Equal({"Servidor não encontrado..."}, captions)
+        Assert.Equal("Iniciar Servidor", f.BtnIniciar.Text)
         Dim settings = Global.TerminaisIP_VT100.My.MySettings.Default
         settings("IpServidor") = "192.0.2.1"
         Try
@@ -82,18 +88,21 @@ Public Class FormTests
     Public Sub VisualizarListsFinalizedComandasOnce()
         Sql("INSERT INTO COMANDAS (CODIGO,TERM,OPER,COMANDA,TOTAL) VALUES (1,3,1,'12','18')",
             "INSERT INTO COMANDAS (CODIGO,TERM,OPER,COMANDA,TOTAL) VALUES (2,3,1,'13','0')",
+            "INSERT INTO COMANDAS (CODIGO,TERM,OPER,COMANDA,TOTAL) VALUES (3,3,9,'14','5')",
             "INSERT INTO ITENS (ITE,COM,OPE,PRO,QTD,PRE,TOT) VALUES (1,1,1,1,2,'7.5',15)",
             "INSERT INTO ITENS (ITE,COM,OPE,PRO,QTD,PRE,TOT) VALUES (2,1,1,2,1,3,3)")
         f.BtnVisualizar.PerformClick()
         f.BtnVisualizar.PerformClick()
         Dim l = f.ListCom.Items.Cast(Of String).ToList()
-        Assert.Equal(11, l.Count)
+        Assert.Equal(17, l.Count)
         Assert.Equal("COMANDA: 12    TERM: 3", l(0))
         Assert.Matches("^DATA: \d\d/\d\d/\d{4}   HORA: \d\d:\d\d:\d\d$", l(1))
         Assert.Equal("OPER: 1 - ANA", l(2))
         Assert.Matches("^1 +1 +CERVEJA +2 +R\$ 7\.50 +R\$ 15\.00$", l(6))
         Assert.Matches("^2 +2 +AGUA +1 +R\$ 3\.00 +R\$ 3\.00$", l(7))
         Assert.EndsWith("TOTAL: R$ 18.00", l(9))
+        ' Comanda 14's operator has no row: no header, and no total carried over from comanda 12.
+        Assert.EndsWith("TOTAL: R$ .00", l(15))
     End Sub
 
     <Fact>
