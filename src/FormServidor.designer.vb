@@ -27,11 +27,11 @@ Partial Class FormServidor
         Me.ListIP = New System.Windows.Forms.ListBox()
         Me.BtnIniciar = New System.Windows.Forms.Button()
         Me.Label1 = New System.Windows.Forms.Label()
-        Me.PrencheLista = New System.Windows.Forms.Timer(Me.components)
+        Me.PreencheLista = New System.Windows.Forms.Timer(Me.components)
         Me.Label2 = New System.Windows.Forms.Label()
         Me.ListCom = New System.Windows.Forms.ListBox()
         Me.BtnVisualizar = New System.Windows.Forms.Button()
-        Me.Button1 = New System.Windows.Forms.Button()
+        Me.BtnExcluir = New System.Windows.Forms.Button()
         Me.ListBox1 = New System.Windows.Forms.ListBox()
         Me.PictureBox1 = New System.Windows.Forms.PictureBox()
         CType(Me.PictureBox1, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -69,7 +69,7 @@ Partial Class FormServidor
         Me.Label1.TabIndex = 2
         Me.Label1.Text = "Terminais Conectados"
         '
-        'PrencheLista
+        'PreencheLista
         '
         '
         'Label2
@@ -105,14 +105,14 @@ Partial Class FormServidor
         Me.BtnVisualizar.Text = "Visualizar Comandas"
         Me.BtnVisualizar.UseVisualStyleBackColor = True
         '
-        'Button1
+        'BtnExcluir
         '
-        Me.Button1.Location = New System.Drawing.Point(555, 357)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(158, 42)
-        Me.Button1.TabIndex = 6
-        Me.Button1.Text = "Excluir Comandas"
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.BtnExcluir.Location = New System.Drawing.Point(555, 357)
+        Me.BtnExcluir.Name = "BtnExcluir"
+        Me.BtnExcluir.Size = New System.Drawing.Size(158, 42)
+        Me.BtnExcluir.TabIndex = 6
+        Me.BtnExcluir.Text = "Excluir Comandas"
+        Me.BtnExcluir.UseVisualStyleBackColor = True
         '
         'ListBox1
         '
@@ -146,7 +146,7 @@ Partial Class FormServidor
         Me.ClientSize = New System.Drawing.Size(777, 522)
         Me.Controls.Add(Me.PictureBox1)
         Me.Controls.Add(Me.ListBox1)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.BtnExcluir)
         Me.Controls.Add(Me.BtnVisualizar)
         Me.Controls.Add(Me.ListCom)
         Me.Controls.Add(Me.Label2)
@@ -166,11 +166,11 @@ Partial Class FormServidor
     Friend WithEvents ListIP As System.Windows.Forms.ListBox
     Friend WithEvents BtnIniciar As System.Windows.Forms.Button
     Friend WithEvents Label1 As System.Windows.Forms.Label
-    Friend WithEvents PrencheLista As System.Windows.Forms.Timer
+    Friend WithEvents PreencheLista As System.Windows.Forms.Timer
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents ListCom As System.Windows.Forms.ListBox
     Friend WithEvents BtnVisualizar As System.Windows.Forms.Button
-    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents BtnExcluir As System.Windows.Forms.Button
     Friend WithEvents ListBox1 As System.Windows.Forms.ListBox
     Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
 End Class

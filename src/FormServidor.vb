@@ -40,7 +40,7 @@ Public Class FormServidor
 
                 ListIP.Items.Clear()
 
-                PrencheLista.Enabled = True
+                PreencheLista.Enabled = True
 
             Else
 
@@ -48,7 +48,7 @@ Public Class FormServidor
                 lstIP.Items.Clear()
                 ListIP.Items.Clear()
                 Servidor.Stop()
-                PrencheLista.Enabled = False
+                PreencheLista.Enabled = False
 
                 ServidorThread.Abort()
 
@@ -68,7 +68,7 @@ Public Class FormServidor
             End If
         End Try
     End Sub
-    Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles PrencheLista.Tick
+    Private Sub PreencheLista_Tick(sender As Object, e As EventArgs) Handles PreencheLista.Tick
 
         ListIP.Items.Clear()
         ' The accept thread changes lstIP: it is held while it is copied and numbered.
@@ -130,13 +130,13 @@ Public Class FormServidor
         Me.Text = " SERVIDOR: " + IpServidor.ToString + " PORTA: " + CStr(Porta)
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles BtnVisualizar.Click
+    Private Sub BtnVisualizar_Click(sender As Object, e As EventArgs) Handles BtnVisualizar.Click
         ' The list is cleared first because ListarComandas appends to the list it receives.
         ListCom.Items.Clear()
         Comanda.ListarComandas(ListCom)
     End Sub
 
-    Private Sub Button1_Click_1(sender As Object, e As EventArgs) Handles Button1.Click
+    Private Sub BtnExcluir_Click(sender As Object, e As EventArgs) Handles BtnExcluir.Click
         ListCom.Items.Clear()
         Comanda.ApagarComandas()
     End Sub

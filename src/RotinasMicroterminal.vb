@@ -154,16 +154,16 @@ Public Class RotinasMicroterminal
                     dados = Replace(dados, vbCr, "")
                     If Not dados = "" And Not dados = "0" Then
                         dr = db.ExecuteAndGetReader("SELECT * FROM PRODUTOS WHERE  CODBAR ='" & Replace(dados, "'", "''") & "'")
-                        Dim tRorina As Integer = 0
+                        Dim tRotina As Integer = 0
                         While dr.Read
-                            tRorina = tRorina + 1
+                            tRotina = tRotina + 1
                             IDP = dr(0).ToString
                             ServerSend(cmd.ApagaTela)
                             ServerCentralizeSendMsg(dr(2))
                             ServerSend(cmd.PosicionaCursorLLCC(2, 1))
                         End While
                         dr.Close()
-                        If tRorina = 1 Then
+                        If tRotina = 1 Then
                             Rotina = 7
                             ServerCompareRotina(Rotina)
                         Else

@@ -109,9 +109,9 @@ Public Class FormTests
     Public Sub ExcluirDeletesAllComandasAndWarnsOnlyWhenThereWereSome()
         Sql("INSERT INTO COMANDAS (TERM,OPER,COMANDA,TOTAL) VALUES (1,1,'12','18')")
         f.BtnVisualizar.PerformClick()
-        Assert.Equal({"Atenção"}, Answering(Sub() f.Button1.PerformClick()))
+        Assert.Equal({"Atenção"}, Answering(Sub() f.BtnExcluir.PerformClick()))
         Assert.Empty(f.ListCom.Items)
         Assert.Equal(0, New FuncoesDatabase().ExecuteAndGetDataTable("SELECT * FROM COMANDAS").Rows.Count)
-        Assert.Empty(Answering(Sub() f.Button1.PerformClick()))
+        Assert.Empty(Answering(Sub() f.BtnExcluir.PerformClick()))
     End Sub
 End Class
