@@ -58,9 +58,8 @@ Public Class FormServidor
             End If
 
         Catch ex As System.Net.Sockets.SocketException
-            ' 10049 means the configured address does not belong to this machine, 10048 that the
-            ' port is in use. The caption is restored because it was changed before Start failed.
-            If ex.ErrorCode = 10049 Or ex.ErrorCode = 10048 Then
+            ' The caption is restored because it was changed before Start failed.
+            If ex.SocketErrorCode = SocketError.AddressNotAvailable Or ex.SocketErrorCode = SocketError.AddressAlreadyInUse Then
                 Dim msg = "Verifique o número do IP e da porta do Servidor"
                 MsgBox(msg, MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "Servidor não encontrado...")
 
@@ -111,8 +110,8 @@ Public Class FormServidor
 
             Catch ex As System.Net.Sockets.SocketException
 
-                ' 10004 is raised when Stop interrupts the blocking accept.
-                If ex.ErrorCode = 10004 Then
+                ' Stop interrupts the blocking accept.
+                If ex.SocketErrorCode = SocketError.Interrupted Then
                     lstIP.Items.Clear()
                     If Microterminal IsNot Nothing Then Microterminal.Close()
                     Exit Sub
