@@ -1,10 +1,6 @@
-Imports System.Data.OleDb
-Imports System.Drawing.Printing
-Imports System.Data.DataSet
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Threading
-Imports System.Threading.Thread
 
 
 Public Class FormServidor
@@ -52,16 +48,14 @@ Public Class FormServidor
 
                 ServidorThread.Abort()
 
-                Dim msg = "Inicie o Servidor e Reinicie os Microterminais."
-                MsgBox(msg, MsgBoxStyle.OkCancel + MsgBoxStyle.Critical, "Servidor parado")
+                MsgBox("Inicie o Servidor e Reinicie os Microterminais.", MsgBoxStyle.OkCancel + MsgBoxStyle.Critical, "Servidor parado")
 
             End If
 
         Catch ex As System.Net.Sockets.SocketException
             ' The caption is restored because it was changed before Start failed.
             If ex.SocketErrorCode = SocketError.AddressNotAvailable Or ex.SocketErrorCode = SocketError.AddressAlreadyInUse Then
-                Dim msg = "Verifique o número do IP e da porta do Servidor"
-                MsgBox(msg, MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "Servidor não encontrado...")
+                MsgBox("Verifique o número do IP e da porta do Servidor", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "Servidor não encontrado...")
 
                 BtnIniciar.Text = "Iniciar Servidor"
             End If
@@ -76,8 +70,8 @@ Public Class FormServidor
 
             Dim n As Integer
             ' Numbers are added only in ListIP, so lstIP keeps bare addresses for the Contains check.
-            For n = 0 To lstIP.Items.Count - 1 Step +1
-                ListIP.Items(n) = (CStr(n + 1) & "-") & ListIP.Items(n)
+            For n = 0 To lstIP.Items.Count - 1
+                ListIP.Items(n) = CStr(n + 1) & "-" & ListIP.Items(n)
             Next
         End SyncLock
 

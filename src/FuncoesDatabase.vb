@@ -105,11 +105,7 @@ Public Class FuncoesDatabase
     End Function
 
     Public Sub New()
-        If Not Connect() Then
-
-        Else
-
-        End If
+        Connect()
     End Sub
 
     Public Sub BeginTransaction()

@@ -1,31 +1,24 @@
 Public Class FuncoesMicroterminal
     Private _Campo As Integer
     Public Function CursorHome() As String
-        CursorHome = vbNullString
         CursorHome = Chr(27) & "[H"
     End Function
     Public Function ApagaTela() As String
-        ApagaTela = vbNullString
         ApagaTela = Chr(27) & "[H" & Chr(27) & "[J"
     End Function
     Public Function ApagaLinha() As String
-        ApagaLinha = vbNullString
         ApagaLinha = Chr(27) & "[K"
     End Function
     Public Function CursorLinhaCima() As String
-        CursorLinhaCima = vbNullString
         CursorLinhaCima = Chr(27) & "[A"
     End Function
     Public Function CursorDeslocaDireita() As String
-        CursorDeslocaDireita = vbNullString
         CursorDeslocaDireita = Chr(27) & "[C"
     End Function
     Public Function Backspace() As String
-        Backspace = vbNullString
         Backspace = Chr(8)
     End Function
     Public Function LineFeed() As String
-        LineFeed = vbNullString
         LineFeed = Chr(10)
     End Function
     Public Function DesabilitaImpressaoSimultanea() As String
@@ -48,8 +41,7 @@ Public Class FuncoesMicroterminal
         SelecionaImpressoraDefaultSerial0 = vbNullString
     End Function
     Public Function PosicionaCursorLLCC(ByVal tlinha As Integer, ByVal tcoluna As Integer) As String
-        PosicionaCursorLLCC = vbNullString
-        PosicionaCursorLLCC = Convert.ToString(Chr(27) & "[" & tlinha & ";" & tcoluna & "H")
+        PosicionaCursorLLCC = Chr(27) & "[" & tlinha & ";" & tcoluna & "H"
 
     End Function
     Public Function SelecionaPortaImpressaoAcionamento() As String

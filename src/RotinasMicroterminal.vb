@@ -58,7 +58,7 @@ Public Class RotinasMicroterminal
     Private Sub ServerSend(ByVal sTx As String)
         Try
             Dim stream As NetworkStream = Microterminal.GetStream()
-            Dim dados As [Byte]() = System.Text.Encoding.ASCII.GetBytes(sTx)
+            Dim dados As Byte() = System.Text.Encoding.ASCII.GetBytes(sTx)
             stream.Write(dados, 0, dados.Length)
             stream.Flush()
 
@@ -93,7 +93,7 @@ Public Class RotinasMicroterminal
                     Dim tRotina As Integer = 0
                     While dr.Read
                         tRotina = tRotina + 1
-                        IDO = dr(0).ToString
+                        IDO = dr(0)
                         ServerSend(cmd.ApagaTela)
                         ServerSend(dr(0) & " - " & dr(1))
                         Rotina = 3
@@ -125,7 +125,7 @@ Public Class RotinasMicroterminal
                         If db.ExecuteQuery(sSql) Then
                             dr = db.ExecuteAndGetReader("SELECT MAX(CODIGO) FROM COMANDAS WHERE TERM = " & IDM)
                             While dr.Read
-                                IDC = dr(0).ToString
+                                IDC = dr(0)
                             End While
                             dr.Close()
                             Rotina = 5
@@ -157,7 +157,7 @@ Public Class RotinasMicroterminal
                         Dim tRotina As Integer = 0
                         While dr.Read
                             tRotina = tRotina + 1
-                            IDP = dr(0).ToString
+                            IDP = dr(0)
                             ServerSend(cmd.ApagaTela)
                             ServerCentralizeSendMsg(dr(2))
                             ServerSend(cmd.PosicionaCursorLLCC(2, 1))
